@@ -2,7 +2,7 @@ Imports SolidEdgeFramework_PBU
 Imports SolidEdgeFrameworkSupport_PBU
 Imports SolidEdgeConstants_PBU
 
-Module SEVariablesFunctions
+Public Module SEVariablesFunctions
 
 #Region "Function bTestVariableExists"
     ''' <summary>
