@@ -1,12 +1,12 @@
-Imports SolidEdgeFrameworkSupport_VALRETIA
-Imports SolidEdgeFramework_VALRETIA
+Imports SolidEdgeFrameworkSupport_PBU
+Imports SolidEdgeFramework_PBU
 
 ''' <summary>
 ''' Reads nominal value, tolerance class, deviations and limits from a drawing dimension as display
 ''' strings. It may change the dimension itself when an old class-fit dimension is converted or a
 ''' class-fit tolerance is read.
 ''' </summary>
-Module SE_Dimensions
+Public Module SE_Dimensions
     ''' <summary>
     ''' These are the numeric values of the API enum. The Select Case on DisplayType below uses the
     ''' same numbers as literals.
