@@ -171,6 +171,7 @@ Public Module SEVariablesFunctions
                     End If
                 End If
                 ToolBase.ReleaseCOM(VarList)
+                VarList = Nothing
 
                 If FoundVariable IsNot Nothing Then
 
@@ -228,8 +229,13 @@ Public Module SEVariablesFunctions
             End If
             CreateVariable = FoundVariable
         Catch e
-            ' Any failure, including a failed create or expose, returns Nothing.
+            ' Any failure, including a failed create or expose, returns Nothing and releases what
+            ' was found or created.
             CreateVariable = Nothing
+            ToolBase.ReleaseCOM(VarList)
+            ToolBase.ReleaseCOM(VarItem)
+            ToolBase.ReleaseCOM(FoundVariable)
+            ToolBase.ReleaseCOM(FoundDimension)
         End Try
 
         ToolBase.ReleaseCOM(CustomVars)
