@@ -8,8 +8,7 @@ Imports SolidEdgeFramework_PBU
 ''' </summary>
 Public Module SE_Dimensions
     ''' <summary>
-    ''' These are the numeric values of the API enum. The Select Case on DisplayType below uses the
-    ''' same numbers as literals.
+    ''' These are the numeric values of the API enum.
     ''' </summary>
     Private Const DDTNominal As DimDispTypeConstants = CType(1, DimDispTypeConstants)
     Private Const DDTBasic As DimDispTypeConstants = CType(5, DimDispTypeConstants)
@@ -79,13 +78,13 @@ Public Module SE_Dimensions
 
         'check if dimension is stringdim, angulardim, chamferdim
         AllowTols = True
-        ' Display types 1, 8, 5, 6 and 10 (nominal, blank, basic, reference, hole/shaft) are never
-        ' reported. Limits display (4) forces the computed value instead of the drawing text.
+        ' Nominal, blank, basic, reference and hole/shaft displays are never reported. A limits
+        ' display forces the computed value instead of the drawing text.
         Select Case SEDim.DisplayType
-            Case 1, 8, 5, 6, 10
+            Case DDTNominal, DDTBlank, DDTBasic, DDTReference, DDTHoleShaft
                 GetDimTolStrings1 = False
                 Exit Function
-            Case 4
+            Case DDTLimits
                 UseDisplayValue = False
         End Select
         'check if dimension is angle dimension or chamferdimension
@@ -165,7 +164,7 @@ Public Module SE_Dimensions
         Select Case DimFilter
             Case 1
                 If IsAngle = True Then
-                    If SEDim.DisplayType = 4 Or SEDim.DisplayType = 2 Then
+                    If SEDim.DisplayType = DDTLimits Or SEDim.DisplayType = DDTTolerance Then
                         AllowTols = GetDimAngularTolerances(SEDim, TdimDF, UTval, LTval)
                     Else
                         RetVal = False
