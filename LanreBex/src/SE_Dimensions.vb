@@ -347,8 +347,8 @@ Public Module SE_Dimensions
             SEDim.DisplayType = DDTTolerance
             SEDim.PrimaryUpperTolerance = "10000"
             SEDim.PrimaryLowerTolerance = "10000"
-            LLTolStr = SEDim.PrimaryUpperTolerance
-            ULTolStr = SEDim.PrimaryLowerTolerance
+            ULTolStr = SEDim.PrimaryUpperTolerance
+            LLTolStr = SEDim.PrimaryLowerTolerance
             SEDim.UseStandardLimitAndFitTolerance = True
             SEDim.DisplayType = DDTClassPM
             If HoleClass IsNot Nothing Then
@@ -360,17 +360,15 @@ Public Module SE_Dimensions
             SEDim.DisplayType = DDTClassfit
         End If
 
-        ' PrimaryUpperTolerance travels through LLTolStr into the upper slot of ParseTolerances
-        ' and ends in ULTolStrVal. The lower tolerance ends in LLTolStrVal.
-        LLTolStr = SEDim.PrimaryUpperTolerance
-        ULTolStr = SEDim.PrimaryLowerTolerance
-        If LLTolStr = Nothing Then
-            LLTolStr = "-"
-        End If
+        ULTolStr = SEDim.PrimaryUpperTolerance
+        LLTolStr = SEDim.PrimaryLowerTolerance
         If ULTolStr = Nothing Then
             ULTolStr = "-"
         End If
-        retVal = ParseTolerances(LLTolStr, ULTolStr, ULTolStrVal, LLTolStrVal)
+        If LLTolStr = Nothing Then
+            LLTolStr = "-"
+        End If
+        retVal = ParseTolerances(ULTolStr, LLTolStr, ULTolStrVal, LLTolStrVal)
 
         If Not retVal Then
             If SEDim.UseStandardLimitAndFitTolerance Or (Not SEDim.UseStandardLimitAndFitTolerance And SEDim.DisplayType = DDTClassPM) Then
@@ -429,8 +427,8 @@ Public Module SE_Dimensions
         Dim LLTolStrVal As Double
         Dim ULTolStr, LLTolStr As String
 
-        LLTolStr = SEDim.PrimaryUpperTolerance
-        ULTolStr = SEDim.PrimaryLowerTolerance
+        ULTolStr = SEDim.PrimaryUpperTolerance
+        LLTolStr = SEDim.PrimaryLowerTolerance
         ' Styles with AngularUnits 2 yield zeros and False.
         If SEDim.Style.AngularUnits = 2 Then
             DimValue = 0
@@ -443,13 +441,13 @@ Public Module SE_Dimensions
         End If
 
 
-        If LLTolStr = Nothing Then
-            LLTolStr = "-"
-        End If
         If ULTolStr = Nothing Then
             ULTolStr = "-"
         End If
-        retVal = ParseTolerances(LLTolStr, ULTolStr, ULTolStrVal, LLTolStrVal)
+        If LLTolStr = Nothing Then
+            LLTolStr = "-"
+        End If
+        retVal = ParseTolerances(ULTolStr, LLTolStr, ULTolStrVal, LLTolStrVal)
 
         If Not retVal Then
             If SEDim.DisplayType = DDTLimits Then
