@@ -34,13 +34,8 @@ Public Module SE_Dimensions
     Public Function GetDimTolStrings(ByVal SEDim As Dimension, ByVal DimFilter As Integer, ByVal ConvertMessage As String, ByRef DimValue As String, _
                                      ByRef TolClass As String, ByRef UpperTolerance As String, ByRef LowerTolerance As String, _
                                      ByRef UpperLimit As String, ByRef LowerLimit As String, DecValue As Integer, DecTol As Integer, DecLimit As Integer) As Boolean
-        Dim ConvMsg As String = ""
-        Dim retval As Boolean
-
-        retval = GetDimTolStrings1(SEDim, DimFilter, ConvertMessage, DimValue, False, _
-                                   TolClass, UpperTolerance, LowerTolerance, UpperLimit, LowerLimit, DecValue, DecTol, DecLimit)
-
-        GetDimTolStrings = retval
+        Return GetDimTolStrings1(SEDim, DimFilter, ConvertMessage, DimValue, False, _
+                                 TolClass, UpperTolerance, LowerTolerance, UpperLimit, LowerLimit, DecValue, DecTol, DecLimit)
     End Function
 
     ''' <summary>
@@ -54,7 +49,6 @@ Public Module SE_Dimensions
                                       ByRef UpperLimit As String, ByRef LowerLimit As String, DecValue As Integer, DecTol As Integer, DecLimit As Integer) As Boolean
         Dim SEDimDisplayData As DisplayData = Nothing
         Dim SEStyle As DimStyle = Nothing
-        Dim RetVal As Boolean
         Dim TolLine As String = ""
         Dim TdimDF As Double
         Dim IsAngle As Boolean
@@ -71,8 +65,6 @@ Public Module SE_Dimensions
         LowerTolerance = ""
         UpperLimit = ""
         LowerLimit = ""
-
-        GetDimTolStrings1 = False
 
         IsAngle = False
 
@@ -167,7 +159,6 @@ Public Module SE_Dimensions
                     If SEDim.DisplayType = DDTLimits Or SEDim.DisplayType = DDTTolerance Then
                         AllowTols = GetDimAngularTolerances(SEDim, TdimDF, UTval, LTval)
                     Else
-                        RetVal = False
                         GetDimTolStrings1 = False
                         Exit Function
                     End If
@@ -180,7 +171,6 @@ Public Module SE_Dimensions
             Case 2
 
                 If IsAngle = True Then
-                    RetVal = False
                     GetDimTolStrings1 = False
                     Exit Function
                 ElseIf SEDim.UseStandardLimitAndFitTolerance = True Or SEDim.DisplayType = DDTClassfit Or SEDim.DisplayType = DDTClassPM Then
@@ -189,13 +179,11 @@ Public Module SE_Dimensions
                         AllowTols = GetDimTolerances(SEDim, TdimDF, TolLine, UTval, LTval)
                     End If
                 Else
-                    RetVal = False
                     GetDimTolStrings1 = False
                     Exit Function
                 End If
             Case 3
                 If SEDim.UseStandardLimitAndFitTolerance = True Or SEDim.DisplayType = DDTClassfit Or SEDim.DisplayType = DDTClassPM Then
-                    RetVal = False
                     GetDimTolStrings1 = False
                     Exit Function
                 End If
@@ -266,8 +254,7 @@ Public Module SE_Dimensions
         DecVal.Insert(0, "0", DecimalPlaces)
 
         Dim fmt As String = "{0:0." & DecVal.ToString & "}"
-        Dim FormattedText As String = String.Format(fmt, Value)
-        Return FormattedText
+        Return String.Format(fmt, Value)
     End Function
 
     ''' <summary>
@@ -475,7 +462,6 @@ Public Module SE_Dimensions
     Private Function CorrectOldDimClass(ByVal SEDim As Dimension, ByRef DimValue As Double, ByRef TolClass As String, MyMessage As String) As Boolean
 
 
-        Dim Dummy() As Char = New Char(10) {}
         CorrectOldDimClass = False
 
         DimValue = SEDim.Value * 1000
@@ -502,13 +488,12 @@ Public Module SE_Dimensions
                         If SEDim.ShaftClassString Is Nothing And SEDim.HoleClassString Is Nothing Then
                             SEDim.UseStandardLimitAndFitTolerance = True
                             SEDim.DisplayType = DDTClassPM
-                            Dummy = TolClass.ToCharArray
                             ' The case of the first character chooses the slot: "H7" becomes a
                             ' hole class and "g6" a shaft class. A symbol starting with a digit
                             ' sets neither, yet standard tolerancing stays on.
-                            If Char.IsUpper(Dummy(0)) Then
+                            If Char.IsUpper(TolClass(0)) Then
                                 SEDim.HoleClassString = TolClass
-                            ElseIf Char.IsLower(Dummy(0)) Then
+                            ElseIf Char.IsLower(TolClass(0)) Then
                                 SEDim.ShaftClassString = TolClass
                             End If
                             SEDim.DisplayType = DDTClassfit
@@ -524,9 +509,6 @@ Public Module SE_Dimensions
         Else
             CorrectOldDimClass = True
         End If
-
-
-        Exit Function
 
     End Function
 End Module
