@@ -18,7 +18,7 @@ Public Module SEVariablesFunctions
         Try
             CustomVars = SEDocument.Variables
 
-            'Try to translate the the variable
+            'Look up the variable
             VarList = CustomVars.Query(VariableName)
 
             If VarList.Count = 1 Then
@@ -51,7 +51,7 @@ Public Module SEVariablesFunctions
         Try
             CustomVars = SEDocument.Variables
 
-            'Try to translate the the variable
+            'Look up the variable
             VarList = CustomVars.Query(VariableName)
 
             If VarList.Count = 1 Then
@@ -88,7 +88,7 @@ Public Module SEVariablesFunctions
         Try
             CustomVars = SEDocument.Variables
 
-            'Try to translate the the variable
+            'Try to translate the variable
             CustomVar = CustomVars.Translate(VariableName)
             If CustomVar IsNot Nothing Then
                 ' Dimensions are never deleted here; only the plain variable type is removed, and
@@ -149,7 +149,7 @@ Public Module SEVariablesFunctions
                 End If
                 ToolBase.ReleaseCOM(VarList)
             Else
-                'Try to translate the the variable
+                'Look up the variable
                 VarList = CustomVars.Query(VariableName)
 
                 If VarList.Count = 0 Then
@@ -163,11 +163,11 @@ Public Module SEVariablesFunctions
 
                     If VarItem.Type = CType(488188096, SolidEdgeConstants_PBU.ObjectType) Then
                         Tool_Commons.g_Logging.WriteLog("VARS", 4, "Found Dimension, no variable create: " & VariableName)
-                        FoundDimension = CType(VarItem, SolidEdgeFrameworkSupport_PBU.Dimension)
+                        FoundDimension = VarItem
                         FoundVariable = Nothing
                     ElseIf VarItem.Type = CType(1984425411, SolidEdgeConstants_PBU.ObjectType) Then
                         Tool_Commons.g_Logging.WriteLog("VARS", 4, "Variable exists: " & VariableName)
-                        FoundVariable = CType(VarItem, SolidEdgeFramework_PBU.variable)
+                        FoundVariable = VarItem
                     End If
                 End If
                 ToolBase.ReleaseCOM(VarList)
